@@ -1,0 +1,71 @@
+Imports System.Windows.Forms
+Imports System.Collections.ObjectModel
+
+Class LinkToCAMMaster
+    Private CAM As New CAMMaster.ToolClass
+    Private IsTrue As Integer = 1
+    Private IsFalse As Integer = 0
+
+    'Private members
+    Private intCAMProcessID As Integer = 0
+    Private cstrCAMProcesses As New Collection(Of Process)
+
+    Friend Function StartCAM() As CAMMaster.ToolClass
+        CAM.Minimize(IsFalse)
+        intCAMProcessID = CAM.GetProcessID()
+        Try
+            Dim intTest As Integer = 0
+            Dim objLinkToCAMMaster As New LinkToCAMMaster
+            intTest = objLinkToCAMMaster.LinkUp(intCAMProcessID)
+            ' A different ID means the tool was restarted, so the old ToolClass is replaced.
+            If intTest <> intCAMProcessID Then
+                CAM = New CAMMaster.ToolClass
+            End If
+        Catch ex As Exception
+            MessageBox.Show(ex.Message)
+        End Try
+        Return CAM
+    End Function
+
+    Friend Function LinkUp(intDesiredCAMMasterID As Integer) As Integer
+        Dim intActiveCAMMasterID As Integer = -1
+        Try
+            ' AppActivate throws when that process has no window to activate; only then is the
+            ' tool restarted.
+            AppActivate(intDesiredCAMMasterID)
+            Return intDesiredCAMMasterID
+        Catch ex As Exception
+            intActiveCAMMasterID = KillCAMMasterAndStartNew(intDesiredCAMMasterID)
+        End Try
+
+        Try
+            ' A -1 from a failed restart also lands here and is returned as is.
+            AppActivate(intActiveCAMMasterID)
+        Catch ex As Exception
+            MessageBox.Show("Unable to link to CAMMaster. Please contact TeldeVan Technical Support")
+        End Try
+
+        Return intActiveCAMMasterID
+    End Function
+
+    Private Function KillCAMMasterAndStartNew(intCAMID As Integer) As Integer
+        Dim intNewCAMID As Integer = -1
+        Dim procCAM As Process = Process.GetProcessById(intCAMID)
+        Dim strCAMName As String = ""
+        Try
+            ' The path must be read before Kill, since an exited process's module can no longer be
+            ' read.
+            Dim mm As ProcessModule = procCAM.MainModule
+            strCAMName = mm.FileName
+            procCAM.Kill()
+            Dim procNewCAM As Process = Process.Start(strCAMName)
+            If procNewCAM IsNot Nothing Then
+                intNewCAMID = procNewCAM.Id
+            End If
+        Catch exFindCAM As Exception
+            MessageBox.Show(exFindCAM.Message)
+        End Try
+
+        Return intNewCAMID
+    End Function
+End Class
