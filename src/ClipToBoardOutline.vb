@@ -161,6 +161,7 @@ Public Class ClipToBoardOutline
     Private Sub ClipToBoardOutline_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         AddEventHandlers()
+        CAM = LTC.StartCAM()
 
         ' The margin saved on the last valid Leave is restored here. A new install shows the
         ' designer default only until this runs.
@@ -193,8 +194,9 @@ Public Class ClipToBoardOutline
                 If .GetLayerElementCounts(intHLLloop) = "" Then Continue For
                 If .LayerName(intHLLloop).Contains("|") Then
                     col.Add(.LayerName(intHLLloop).Replace("|"c, "_"c) & "|" & .LayerVisible(intHLLloop).ToString)
+                Else
+                    col.Add(.LayerName(intHLLloop) & "|" & .LayerVisible(intHLLloop).ToString)
                 End If
-                col.Add(.LayerName(intHLLloop) & "|" & .LayerVisible(intHLLloop).ToString)
             Next
 
             If col.Count <> 0 Then
