@@ -175,6 +175,10 @@ Public Class ClipToBoardOutline
         Dim intHighestLoadedLayer As Int32
         Dim intLayerCount As Int32
 
+        ' Clear only removes the old checkboxes, so they are disposed first.
+        For intControlLoop As Int32 = pnlLayersToClip.Controls.Count - 1 To 0 Step -1
+            pnlLayersToClip.Controls(intControlLoop).Dispose()
+        Next
         If pnlLayersToClip.Controls.Count <> 0 Then pnlLayersToClip.Controls.Clear()
         If cboSelectBoardOutlineLayer.Items.Count <> 0 Then cboSelectBoardOutlineLayer.Items.Clear()
 
@@ -529,7 +533,7 @@ Public Class ClipToBoardOutline
                 Next
 
                 'If above loop completed without exiting it must mean that count was not available
-                If blnFoundNumberPathGroups Then
+                If Not blnFoundNumberPathGroups Then
                     .SelectionCriterion = "ClosedPaths"
                     .SelectGlobalEx("New")
                     strSelectedRoutingPaths = .SelectedRoutingPaths
@@ -569,6 +573,9 @@ Public Class ClipToBoardOutline
                     End While
 
                     If intNewNumberOfPolygons = 0 Then
+                        .LayerDelete(intTraceLayer, "All", IsFalse)
+                        .CurrentLayer = 1
+                        .SelectionCriterion = "Any"
                         Return "The script tries to convert" & vbNewLine & "the board outline to a polygon" & vbNewLine & "using a maximum tolerance of 0.015""." & vbNewLine & vbNewLine & "The board outline could not" & vbNewLine & "be converted to a polygon" & vbNewLine & "with this tolerance." & vbNewLine & vbNewLine & "Most likely, this means there" & vbNewLine & "is an open in the board outline." & vbNewLine & vbNewLine & "You must create a valid board" & vbNewLine & "outline to use this script."
                     End If
 

@@ -50,17 +50,22 @@ Class LinkToCAMMaster
 
     Private Function KillCAMMasterAndStartNew(intCAMID As Integer) As Integer
         Dim intNewCAMID As Integer = -1
-        Dim procCAM As Process = Process.GetProcessById(intCAMID)
         Dim strCAMName As String = ""
         Try
+            ' A process that has already exited can't be found, and -1 is returned.
+            Dim procCAM As Process = Process.GetProcessById(intCAMID)
             ' The path must be read before Kill, since an exited process's module can no longer be
             ' read.
             Dim mm As ProcessModule = procCAM.MainModule
             strCAMName = mm.FileName
             procCAM.Kill()
+            procCAM.Dispose()
             Dim procNewCAM As Process = Process.Start(strCAMName)
             If procNewCAM IsNot Nothing Then
                 intNewCAMID = procNewCAM.Id
+                ' The caller activates the new tool, which it can do only once its window takes input.
+                procNewCAM.WaitForInputIdle()
+                procNewCAM.Dispose()
             End If
         Catch exFindCAM As Exception
             MessageBox.Show(exFindCAM.Message)

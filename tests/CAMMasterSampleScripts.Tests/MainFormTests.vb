@@ -16,6 +16,18 @@ Public Class MainFormTests
     End Sub
 
     <Fact>
+    Public Sub LinkToAToolThatHasExitedSaysSoAndGivesNoID()
+        Dim procGone As Process = Process.Start("/bin/true")
+        procGone.WaitForExit()
+        Dim intLinked As Integer = 0
+        Dim said As List(Of String) = Answering(Sub() intLinked = New LinkToCAMMaster().LinkUp(procGone.Id))
+        ' With no ID the start makes a new ToolClass rather than keep the old one.
+        Assert.Equal(-1, intLinked)
+        Assert.Equal(2, said.Count)
+        Assert.StartsWith(": Unable to link", said(1))
+    End Sub
+
+    <Fact>
     Public Sub HelpAboutShowsProductAndVersionAndOkClosesIt()
         Using frm As MainForm = ShowMainForm()
             Dim said As List(Of String) = Answering(Sub() frm.AboutToolStripMenuItem.PerformClick())
