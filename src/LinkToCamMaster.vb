@@ -1,5 +1,4 @@
 Imports System.Windows.Forms
-Imports System.Collections.ObjectModel
 
 Class LinkToCAMMaster
     Private CAM As New CAMMaster.ToolClass
@@ -8,17 +7,15 @@ Class LinkToCAMMaster
 
     'Private members
     Private intCAMProcessID As Integer = 0
-    Private cstrCAMProcesses As New Collection(Of Process)
 
     Friend Function StartCAM() As CAMMaster.ToolClass
         CAM.Minimize(IsFalse)
         intCAMProcessID = CAM.GetProcessID()
         Try
-            Dim intTest As Integer = 0
             Dim objLinkToCAMMaster As New LinkToCAMMaster
-            intTest = objLinkToCAMMaster.LinkUp(intCAMProcessID)
+            Dim intLinkedCAMProcessID As Integer = objLinkToCAMMaster.LinkUp(intCAMProcessID)
             ' A different ID means the tool was restarted, so the old ToolClass is replaced.
-            If intTest <> intCAMProcessID Then
+            If intLinkedCAMProcessID <> intCAMProcessID Then
                 CAM = New CAMMaster.ToolClass
             End If
         Catch ex As Exception
@@ -56,8 +53,7 @@ Class LinkToCAMMaster
             Dim procCAM As Process = Process.GetProcessById(intCAMID)
             ' The path must be read before Kill, since an exited process's module can no longer be
             ' read.
-            Dim mm As ProcessModule = procCAM.MainModule
-            strCAMName = mm.FileName
+            strCAMName = procCAM.MainModule.FileName
             procCAM.Kill()
             procCAM.Dispose()
             Dim procNewCAM As Process = Process.Start(strCAMName)
