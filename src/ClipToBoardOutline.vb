@@ -120,7 +120,7 @@ Public Class ClipToBoardOutline
                 ' Digits, control keys, "." and Enter pass. Text with several dots can still get
                 ' through, so txtTextBox_Leave does the real parse.
                 If Not Char.IsNumber(kea.KeyChar) AndAlso Not Char.IsControl(kea.KeyChar) Then
-                    If kea.KeyChar <> "."c AndAlso kea.KeyChar <> Chr(13) Then
+                    If kea.KeyChar <> "."c AndAlso kea.KeyChar <> ControlChars.Cr Then
 
                         Beep()
                         kea.Handled = True
@@ -173,7 +173,6 @@ Public Class ClipToBoardOutline
     Private Function RefreshLayerList() As String
         Dim strResults As String = "OK"
         Dim intHighestLoadedLayer As Int32
-        Dim intLayerCount As Int32
 
         ' Clear only removes the old checkboxes, so they are disposed first.
         For intControlLoop As Int32 = pnlLayersToClip.Controls.Count - 1 To 0 Step -1
@@ -181,8 +180,6 @@ Public Class ClipToBoardOutline
         Next
         If pnlLayersToClip.Controls.Count <> 0 Then pnlLayersToClip.Controls.Clear()
         If cboSelectBoardOutlineLayer.Items.Count <> 0 Then cboSelectBoardOutlineLayer.Items.Clear()
-
-        intLayerCount = 0
 
         With CAM
             intHighestLoadedLayer = .GetHighestLoadedLayer
@@ -212,26 +209,26 @@ Public Class ClipToBoardOutline
 
                     cboSelectBoardOutlineLayer.Items.Add(strArray(0).Trim)
 
-                    Dim txt As New CheckBox
-                    txt.Name = "chkCB_" & intColLoop.ToString
+                    Dim chk As New CheckBox
+                    chk.Name = "chkCB_" & intColLoop.ToString
                     ' A checkbox starts in the layer's current CAMMaster visibility, where "1"
                     ' means visible.
                     If strArray(1) = "1" Then
-                        txt.Checked = True
+                        chk.Checked = True
                     Else
-                        txt.Checked = False
+                        chk.Checked = False
                     End If
-                    txt.Left = 0
-                    txt.Width = pnlLayersToClip.Width - 10
-                    txt.Text = strArray(0).Trim
+                    chk.Left = 0
+                    chk.Width = pnlLayersToClip.Width - 10
+                    chk.Text = strArray(0).Trim
                     ' Rows are stacked at 22 pixels each, 20 high plus a gap of 2. For example,
                     ' the fifth checkbox (index 4) sits at Top = 88.
-                    txt.Top = intColLoop * (intLabelHeight + intDistanceBetweenLabels)
-                    txt.Parent = pnlLayersToClip
+                    chk.Top = intColLoop * (intLabelHeight + intDistanceBetweenLabels)
+                    chk.Parent = pnlLayersToClip
 
                     ' The handler is attached after Checked is set, so building the list does not
                     ' write visibility back to CAMMaster.
-                    AddHandler txt.CheckedChanged, AddressOf chkCheckBox_CheckedChanged
+                    AddHandler chk.CheckedChanged, AddressOf chkCheckBox_CheckedChanged
                 Next
 
                 'set board outline layer if available
@@ -330,7 +327,7 @@ Public Class ClipToBoardOutline
         Dim intBoardOutlineLayerPolygon, intBoardOutlineLayer, intLayerCopies As Int32
 
         'layers that were modified
-        Dim colAbortDelete As New ObjectModel.Collection(Of String)
+        Dim colModifiedLayers As New ObjectModel.Collection(Of String)
 
 
         'building board outline polygon
@@ -378,8 +375,7 @@ Public Class ClipToBoardOutline
                 .CurrentLayer = intBoardOutlineLayerPolygon
                 .MakeOnlyVisibleLayers(intBoardOutlineLayer.ToString & ", " & intBoardOutlineLayerPolygon.ToString & ", " & intLayerCopies.ToString)
 
-                Dim intNumberOfOpens As Int32 = 0
-                intNumberOfOpens = .ClipToPoly(IsTrue, dblClipMargin, intBoardOutlineLayer, intBoardOutlineLayerPolygon, intLayerCopies)
+                Dim intNumberOfOpens As Int32 = .ClipToPoly(IsTrue, dblClipMargin, intBoardOutlineLayer, intBoardOutlineLayerPolygon, intLayerCopies)
                 ' A nonzero result means elements cross or lie outside the outline. Only then is
                 ' the user asked, and nothing is changed without a Yes.
                 If intNumberOfOpens <> 0 Then
@@ -404,7 +400,7 @@ Public Class ClipToBoardOutline
                             .LayerNegative(intLoop) = intNegativeFlag
                             .LayerScratch(intLoop) = intScratchFlag
 
-                            colAbortDelete.Add(.LayerName(intLoop)) ' this layer was modified
+                            colModifiedLayers.Add(.LayerName(intLoop)) ' this layer was modified
 
                         Case DialogResult.No
                             'continues to next layer
@@ -441,17 +437,17 @@ Public Class ClipToBoardOutline
             .ZoomShowAll()
 
             'show which layers were chnaged
-            Dim strResults2 As String = ""
+            Dim strModifiedLayers As String = ""
             ' Only layers answered Yes are listed, one per line.
-            For Each strName As String In colAbortDelete
-                If strResults2 = "" Then
-                    strResults2 = strName
+            For Each strName As String In colModifiedLayers
+                If strModifiedLayers = "" Then
+                    strModifiedLayers = strName
                 Else
-                    strResults2 = strResults2 & vbNewLine & strName
+                    strModifiedLayers = strModifiedLayers & vbNewLine & strName
                 End If
             Next
-            If strResults2 <> "" Then
-                MessageBox.Show("The following layers were modified:" & vbNewLine & vbNewLine & strResults2, "Layers Modified", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            If strModifiedLayers <> "" Then
+                MessageBox.Show("The following layers were modified:" & vbNewLine & vbNewLine & strModifiedLayers, "Layers Modified", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Else
                 MessageBox.Show("No layers were modified.", "No Changes", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
